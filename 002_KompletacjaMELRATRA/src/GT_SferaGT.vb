@@ -613,7 +613,7 @@ Public Class GT_SferaGT
     ''' <summary>
     ''' Supported for Navireo, Subiekt and Gestor only.
     ''' </summary>
-    Public Function TwManager() As KontrahenciManager
+    Public Function TwManager() As TowaryManager
         Dim liObj As TowaryManager = Nothing
 
         Try

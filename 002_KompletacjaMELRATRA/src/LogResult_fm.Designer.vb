@@ -80,6 +80,7 @@ Partial Class LogResult_fm
         Me.tx_Opis.ScrollBars = System.Windows.Forms.RichTextBoxScrollBars.Vertical
         Me.tx_Opis.Size = New System.Drawing.Size(989, 218)
         Me.tx_Opis.TabIndex = 1
+        Me.tx_Opis.ContextMenuStrip = Me.Result_Context_Menu_Strip
         '
         'bt_przerwij
         '

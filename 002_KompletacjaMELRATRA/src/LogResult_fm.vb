@@ -234,4 +234,7 @@ Friend Class LogResult_fm
         ' Set last, so InitOK True means the window is shown and activated.
         InitOK = True
     End Sub
+    Private Sub KopiujDoSchowkaToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles KopiujDoSchowkaToolStripMenuItem.Click
+        If tx_Opis.TextLength > 0 Then Clipboard.SetText(tx_Opis.Text)
+    End Sub
 End Class
