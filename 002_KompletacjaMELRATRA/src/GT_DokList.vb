@@ -1081,6 +1081,9 @@ Public Class GT_DokList
                 dgv_dok.DataSource = DtDok
                 lb_IloscDok.Text = "Ilość dokumentów: " & DtDok.Rows.Count.ToString("### ### ### ### ##0")
                 For Each Colm As DataColumn In DtDok.Columns
+                    ' Mono nie tworzy kolumn dla Byte() (image): dodaje się je jako niezwiązane kolumny
+                    ' obrazków, które CellFormatting wypełnia.
+                    If dgv_dok.Columns(Colm.ColumnName) Is Nothing Then dgv_dok.Columns.Add(New DataGridViewImageColumn With {.Name = Colm.ColumnName})
                     ' Every column starts hidden and read-only. A column added to sqlDok stays
                     ' invisible unless it is configured below.
                     dgv_dok.Columns(Colm.ColumnName).Visible = False : dgv_dok.Columns(Colm.ColumnName).ReadOnly = True
