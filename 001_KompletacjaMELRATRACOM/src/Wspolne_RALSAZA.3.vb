@@ -745,7 +745,7 @@ Partial Public Class Wspolne_RALSAZA
                     End If
                     j = j + 1
                 Loop
-                strArrOut.Add(tmpStr2)
+                If tmpStr2.Length > 0 Then strArrOut.Add(tmpStr2)
             End If
         Next
         If strArrOut.Count = 0 Then strArrOut.Add("")

@@ -39,3 +39,4 @@ INSERT INTO sl_FormaPlatnosci VALUES (7, 'Przelew 14 dni', 2);
 INSERT INTO sl_Panstwo VALUES (7, 'Niemcy', true, 'DE');
 INSERT INTO sl_KrajPochodzenia VALUES (7, 'Francja', 'FR');
 INSERT INTO vwPoziomyCenWaluty VALUES (7, 'Cena hurtowa', 'EUR');
+SELECT setval(pg_get_serial_sequence('dbo.dok__dokument', 'dok_id'), 100);
