@@ -18,7 +18,7 @@ PSQL="psql -q -v ON_ERROR_STOP=1 -h $PG_DANE -p $PG_PORT -U postgres"
 $PSQL -d postgres -c "DROP DATABASE IF EXISTS $BAZA WITH (FORCE)" \
   -c "DO \$\$ BEGIN IF NOT EXISTS (SELECT FROM pg_roles WHERE rolname = '$SQL_LOGIN') THEN CREATE ROLE $SQL_LOGIN LOGIN; END IF; END \$\$" \
   -c "ALTER ROLE $SQL_LOGIN PASSWORD '$SQL_HASLO'" -c "CREATE DATABASE $BAZA OWNER $SQL_LOGIN" -c "ALTER DATABASE $BAZA SET search_path = dbo, public"
-$PSQL -d "$BAZA" -c "SET ROLE $SQL_LOGIN" -f stubs/SerwerSQL/schemat.sql -f stubs/SerwerSQL/dane.sql
+$PSQL -d "$BAZA" -c "SET ROLE $SQL_LOGIN" -f stubs/SerwerSQL/schemat.sql -f stubs/SerwerSQL/dane.sql >/dev/null
 pkill -f "SerwerSQL.exe $SQL_PORT " || true
 nohup mono bin/SerwerSQL.exe "$SQL_PORT" 127.0.0.1 "$PG_PORT" > "$PG_DANE/serwersql.log" 2>&1 &
 for i in $(seq 50); do (echo > "/dev/tcp/127.0.0.1/$SQL_PORT") 2>/dev/null && exit 0; sleep 0.2; done

@@ -2,7 +2,7 @@
 ' napisem OLE DB, implementuje IZestawienieComDane, zapisuje ścieżkę DLL w rejestrze jak rejestracja
 ' wtyczki, tworzy KompletacjaMELRATRAClass, wypisuje Nazwa, Opis i Programy i woła Wykonaj.
 ' Użycie: Gospodarz.exe "Provider=SQLOLEDB;Data Source=...;Initial Catalog=...;User ID=...;Password=..." IDENTYFIKATOR MAGAZYN WERSJA
-Module Gospodarz
+Public Module Gospodarz
 
     Public Class DaneGospodarza
         Implements ZestManLib.IZestawienieComDane
