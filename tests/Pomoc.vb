@@ -44,4 +44,26 @@ Module Pomoc
         End Try
         Return Teksty
     End Function
+    ''' <summary>Pole prywatne obiektu (klasy testowane trzymają kontrolki wyboru w polach prywatnych).</summary>
+    Public Function Pole(Obiekt As Object, Nazwa As String) As Object
+        Return Obiekt.GetType.GetField(Nazwa, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Instance).GetValue(Obiekt)
+    End Function
+
+    ''' <summary>Obsługa dla ZKomunikatami: wykonuje Akcja na każdym otwartym oknie typu T.</summary>
+    Public Function NaOknie(Of T As Form)(Akcja As Action(Of T)) As Action
+        Return Sub()
+                   For Each f As T In Application.OpenForms.OfType(Of T).ToList()
+                       Akcja(f)
+                   Next
+               End Sub
+    End Function
+
+    ''' <summary>Czeka (z obsługą komunikatów) aż warunek się spełni, najwyżej 10 s.</summary>
+    Public Function Poczekaj(Warunek As Func(Of Boolean)) As Boolean
+        Dim Koniec As Date = Now.AddSeconds(10)
+        While Not Warunek() AndAlso Now < Koniec
+            Application.DoEvents() : Threading.Thread.Sleep(50)
+        End While
+        Return Warunek()
+    End Function
 End Module
