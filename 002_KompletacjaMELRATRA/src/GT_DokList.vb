@@ -1078,6 +1078,8 @@ Public Class GT_DokList
             Cursor = Cursors.WaitCursor
             Application.DoEvents()
             If sql_Select(MySqlConn, True, DtDok, sqlDok & Environment.NewLine & Lfiltr & Environment.NewLine & sqlDokOrder, "Błąd przygotowania tabeli dokumentów", Nothing, 1500, Nothing) Then
+                ' Mono odtwarza kolumny siatki przy tworzeniu jej uchwytu, więc uchwyt powstaje przed ich ustawieniem.
+                If Not dgv_dok.IsHandleCreated Then dgv_dok.Handle.ToString()
                 dgv_dok.DataSource = DtDok
                 lb_IloscDok.Text = "Ilość dokumentów: " & DtDok.Rows.Count.ToString("### ### ### ### ##0")
                 For Each Colm As DataColumn In DtDok.Columns
