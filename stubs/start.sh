@@ -1,10 +1,15 @@
 #!/usr/bin/env bash
-# Uruchamia zastępstwo SQL Server na czystej maszynie: własny klaster PostgreSQL (jako użytkownik
-# postgres, na własnym porcie i folderze gniazd), schemat i dane przykładowe (baza tworzona od nowa),
-# potem stubs/SerwerSQL (bin/SerwerSQL.exe musi być zbudowany). Ustawienia: PG_PORT, SQL_PORT,
-# BAZA, SQL_LOGIN, SQL_HASLO, PG_DANE.
+# Na czystej maszynie: instaluje brakujące pakiety (Mono, PostgreSQL), buduje całość do bin/ i uruchamia
+# zastępstwo SQL Server: własny klaster PostgreSQL (jako użytkownik postgres, na własnym porcie i folderze
+# gniazd), schemat i dane przykładowe (baza tworzona od nowa), potem stubs/SerwerSQL na 127.0.0.1.
+# Ustawienia: PG_PORT, SQL_PORT, BAZA, SQL_LOGIN, SQL_HASLO, PG_DANE.
 set -e
 cd "$(dirname "$0")/.."
+BRAK=""
+command -v mono >/dev/null || BRAK="$BRAK mono-complete"
+ls /usr/lib/postgresql/*/bin/initdb >/dev/null 2>&1 || BRAK="$BRAK postgresql"
+if [ -n "$BRAK" ]; then apt-get update -qq && DEBIAN_FRONTEND=noninteractive apt-get install -y -qq $BRAK >/dev/null; fi
+dotnet build KompletacjaMELRATRA.sln -nologo -v q
 : "${PG_PORT:=55432}" "${SQL_PORT:=14330}" "${BAZA:=melratra}" "${SQL_LOGIN:=melratra}" "${SQL_HASLO:=Melratra1}" "${PG_DANE:=/tmp/melratra-pg}"
 PGBIN=$(ls -d /usr/lib/postgresql/*/bin | tail -1)
 jako_pg() { if [ "$(id -u)" = 0 ]; then su postgres -s /bin/bash -c "$1"; else bash -c "$1"; fi; }

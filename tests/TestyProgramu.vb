@@ -187,12 +187,12 @@ Public Class TestyProgramu
             Assert.True(Poczekaj(Function() Fm.IsHandleCreated AndAlso Fm.Visible))
             Pasek.ProgressInfo("Krok 1")
             Pasek.ProgressPercent(40)
-            Dim Opis As String = "", Procent As Integer, Polozenie As Point
+            Dim Opis As String = "", Procent As Integer
             Fm.Invoke(Sub()
-                          Opis = Fm.lb_info.Text : Procent = Fm.pg_info.Value : Polozenie = Fm.Location
+                          Opis = Fm.lb_info.Text : Procent = Fm.pg_info.Value
                       End Sub)
             Assert.Equal({"Krok 1", "40"}, {Opis, Procent.ToString})
-            Assert.Equal(New Point(100 + (600 - Fm.Width) \ 2, 100 + (400 - Fm.Height) \ 2).X, Polozenie.X, 1)
+            Assert.Equal(New Point(100 + (600 - Fm.Width) \ 2, 100 + (400 - Fm.Height) \ 2), Fm.StartPoint)
             Pasek.PgStop()
             Assert.True(Poczekaj(Function() Not Pasek.ProgressWork))
         End Using

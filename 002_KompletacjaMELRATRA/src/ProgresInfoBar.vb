@@ -34,8 +34,9 @@ Public Class ProgresInfoBar
         LbgwLogResult_work = True
         LbgwLogResult.RunWorkerAsync()
         Application.DoEvents()
-        ' Blocks the caller, polling every 500 ms, until DoWork has created the form.
-        While Lffm Is Nothing
+        ' Blocks the caller, polling every 500 ms, until DoWork has created the form and its window,
+        ' so ProgressInfo and PgStop can Invoke on it.
+        While Lffm Is Nothing OrElse Not Lffm.IsHandleCreated
             Thread.Sleep(500)
         End While
     End Sub
