@@ -116,6 +116,12 @@ Public Class TestyStartu
                     f.dgv_dok.Rows(1).Selected = True : f.dgv_dok.Rows(2).Selected = True
                     f.WybierzZaznaczoneToolStripMenuItem.PerformClick()
                     Assert.Equal({"PA 1/2026", "ZK 1/2026"}, Zaznaczone(f))
+                    ' podwójne kliknięcie i kliknięcie w kolumnę wyboru przełączają wybrane wiersze
+                    Dim Mysz As New MouseEventArgs(MouseButtons.Left, 2, 0, 0, 0)
+                    f.GetType.GetMethod("dgv_dok_DblClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {Nothing, New DataGridViewCellMouseEventArgs(5, 1, 0, 0, Mysz)})
+                    Assert.Empty(Zaznaczone(f))
+                    f.GetType.GetMethod("dgv_dok_CellClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {Nothing, New DataGridViewCellMouseEventArgs(0, 1, 0, 0, Mysz)})
+                    Assert.Equal({"PA 1/2026", "ZK 1/2026"}, Zaznaczone(f))
                     f.bt_Ok.PerformClick()
                 Next
             End Sub)
