@@ -75,6 +75,10 @@ Public Class TestyStartu
                     Assert.Matches("^Ilość dokumentów:\s+11$", f.lb_IloscDok.Text)
                     Assert.Equal({True, False, False, True, "Dokumument"}, {f.dgv_dok.Columns("Dokum").Visible, f.dgv_dok.Columns("dok_id").Visible, f.dgv_dok.Columns("Rez").Visible, f.dgv_dok.Columns("Zaznacz").Visible, CObj(f.dgv_dok.Columns("Dokum").HeaderText)})
                     Assert.Equal(100D, CDec(CType(Pole(f, "DtDok"), DataTable).Select("Dokum='FS 3/2026'")(0)("WartN")))
+                    Dim Uklad As Func(Of String) = Function() String.Join(",", f.dgv_dok.Columns.Cast(Of DataGridViewColumn).Where(Function(c) c.Visible).OrderBy(Function(c) c.DisplayIndex).Select(Function(c) c.Name & ":" & c.Width))
+                    Dim PierwszyUklad As String = Uklad()
+                    ' pusta komórka obrazka (PA bez statusu) nie jest pokazywana jako brakujący obraz
+                    Assert.NotNull(f.dgv_dok.Rows(1).Cells("Status").FormattedValue)
                     ' magazyn, typ dokumentu (z przeładowaniem flag), flaga, kategoria
                     Dim Mag As GT_WyborMagazynu = CType(Pole(f, "CmbM_Mag"), GT_WyborMagazynu)
                     Mag.WybierzMagazyn(2)
@@ -98,6 +102,8 @@ Public Class TestyStartu
                     Kat.WybierzBrak()
                     Assert.Equal({"PA 1/2026", "FSzal 1/2026", "ZK 2/2026", "ZK 3/2026", "ZKzal 4/2026", "ZK 5/2026"}, Dokumenty(f))
                     Kat.WybierzDowolny()
+                    ' po odświeżeniu kolumny i szerokości jak przy pierwszym wczytaniu, Zaznacz pod indeksem 0
+                    Assert.Equal({"Zaznacz", PierwszyUklad}, {f.dgv_dok.Columns(0).Name, Uklad()})
                     ' F8: wyszukiwanie tekstu, zaznaczanie widocznych, odwracanie, przełączanie wybranych
                     Klawisz(f, Keys.F8)
                     Assert.True(f.PanelF8.Visible)

@@ -88,6 +88,7 @@ Public Class GT_DokList
     Private ReadOnly FlagaImage(100) As Bitmap               ' Obrazy Flag
     Private ReadOnly dokStatusImage(10) As Bitmap            ' Obrazy Statusów
     Private ReadOnly dokTypImage(24) As Bitmap               ' Obrazy typow
+    Private ReadOnly PustyObraz As New Bitmap(1, 1)          ' Pusta komórka obrazka (Mono rysuje Nothing jako krzyżyk)
     Private TypGlownyDok As Boolean = False
     Private LsDokTypWybr As New List(Of StrDokTyp)
     Private LWinForm As Form                ' Formularz z którego wywoływana jest ta procedura - używane do zmiany kursora myszy
@@ -537,6 +538,7 @@ Public Class GT_DokList
             e.Value = dokTypImage(Typ)
             dgv_dok.Rows(e.RowIndex).Cells(e.ColumnIndex).ToolTipText = Komunikat
         End If
+        If e.Value Is Nothing AndAlso TypeOf dgv_dok.Columns(e.ColumnIndex) Is DataGridViewImageColumn Then e.Value = PustyObraz
     End Sub
 
     Public Function InitDokList(SqlCon As SqlConnection, TypDok() As Integer, RodzajDokumentow As RodzajWyboruDokumentowEnum,
@@ -1073,6 +1075,8 @@ Public Class GT_DokList
             ' Unbind before clearing, so the grid never shows a table whose columns are being
             ' dropped.
             dgv_dok.DataSource = Nothing
+            ' Mono zostawia po odwiązaniu dodane niżej kolumny obrazków; bez nich kolejne wczytanie ma kolumny jak pierwsze.
+            dgv_dok.Columns.Clear()
             ' Columns are cleared too, so no column from an earlier load stays in the table.
             DtDok.Clear() : DtDok.Rows.Clear() : DtDok.Columns.Clear()
             Cursor = Cursors.WaitCursor
@@ -1121,6 +1125,8 @@ Public Class GT_DokList
                 dgv_dok.Columns("dok_Uwagi").Visible = DokUwagiWidoczne : dgv_dok.Columns("dok_Uwagi").HeaderText = "Uwagi" : dgv_dok.Columns("dok_Uwagi").FillWeight = 70 : dgv_dok.Columns("dok_Uwagi").DisplayIndex = 14
                 dgv_dok.Columns("flw").Visible = DokFlagiWidoczne : dgv_dok.Columns("flw").HeaderText = "FW"                                 ' Flagi
                 dgv_dok.Columns("flw").AutoSizeMode = DataGridViewAutoSizeColumnMode.None : dgv_dok.Columns("flw").DefaultCellStyle.Alignment = DataGridViewContentAlignment.MiddleCenter : dgv_dok.Columns("flw").DefaultCellStyle.NullValue = Nothing : dgv_dok.Columns("flw").Resizable = DataGridViewTriState.NotSet : dgv_dok.Columns("flw").DisplayIndex = 15 : dgv_dok.Columns("flw").Width = 30
+                ' Mono przelicza szerokości kolumn Fill dopiero przy układzie siatki.
+                dgv_dok.PerformLayout()
                 PrgInit = True
                 ' Reapplies the tx_F8 text filter when the panel is open.
                 If PanelF8.Visible Then bt_F8_OK_Click(Nothing, Nothing)
