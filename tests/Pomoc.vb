@@ -8,6 +8,13 @@ Module Pomoc
         Return New SqlClient.SqlConnection("server=" & SerwerSql & ";uid=melratra;pwd=" & Haslo & ";database=melratra")
     End Function
 
+    ''' <summary>Dane, które gospodarz (stubs/Gospodarz) podaje wtyczce: otwarte połączenie ADODB, operator, magazyn 2.</summary>
+    Public Function DaneGospodarza(Identyfikator As String, Optional Wersja As String = "1.47.2") As Gospodarz.Gospodarz.DaneGospodarza
+        Dim Dane As New Gospodarz.Gospodarz.DaneGospodarza With {.Connection = New ADODB.Connection, .PersonelIdentyfikator = Identyfikator, .MagazynId = 2, .WersjaBazyDanych = Wersja}
+        Dane.Connection.Open("Provider=SQLOLEDB;Data Source=" & SerwerSql & ";Initial Catalog=melratra;User ID=melratra;Password=Melratra1")
+        Return Dane
+    End Function
+
     ''' <summary>Wykonuje akcję na nowym wątku w podanej kulturze (program zakłada polską).</summary>
     Public Sub WKulturze(Kultura As String, Akcja As Action)
         Dim Wyjatek As Exception = Nothing

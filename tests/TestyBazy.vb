@@ -157,12 +157,6 @@ Public Class TestyBazy
         End Using
     End Sub
 
-    Private Function DaneGospodarza(Identyfikator As String, Wersja As String) As Gospodarz.Gospodarz.DaneGospodarza
-        Dim Dane As New Gospodarz.Gospodarz.DaneGospodarza With {.Connection = New ADODB.Connection, .PersonelIdentyfikator = Identyfikator, .MagazynId = 2, .WersjaBazyDanych = Wersja}
-        Dane.Connection.Open("Provider=SQLOLEDB;Data Source=" & SerwerSql & ";Initial Catalog=melratra;User ID=melratra;Password=Melratra1")
-        Return Dane
-    End Function
-
     <Fact>
     Public Sub GTConnection_UzytkownikWersjaIBledy()
         Dim s As GT_COM.StructBazaSQL = GT_COM.GTConnection(DaneGospodarza("JKOWAL", "1.47.2"))

@@ -5,12 +5,6 @@ Public Class TestyWtyczki
 
     Private Shared ReadOnly SciezkaDll As String = GetType(KompletacjaMELRATRAClass).Assembly.Location
 
-    Private Shared Function DaneGospodarza(Identyfikator As String) As Gospodarz.Gospodarz.DaneGospodarza
-        Dim Dane As New Gospodarz.Gospodarz.DaneGospodarza With {.Connection = New ADODB.Connection, .PersonelIdentyfikator = Identyfikator, .MagazynId = 2, .WersjaBazyDanych = "1.47.2"}
-        Dane.Connection.Open("Provider=SQLOLEDB;Data Source=" & SerwerSql & ";Initial Catalog=melratra;User ID=melratra;Password=Melratra1")
-        Return Dane
-    End Function
-
     ''' <summary>Wiersze poleceń procesów programu (pod Mono nazwą procesu jest mono-sgen, więc szuka się po /proc).</summary>
     Private Shared Function ProcesyProgramu() As Dictionary(Of Integer, String())
         Dim Wynik As New Dictionary(Of Integer, String())
