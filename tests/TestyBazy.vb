@@ -57,6 +57,9 @@ Public Class TestyBazy
             Assert.True(sql_Select_Value(Con, True, Nr, "SELECT dok_NrPelny FROM dbo.dok__Dokument WHERE dok_Id=" & Id, "dok_NrPelny"))
             Assert.Equal("FS 99/2026", Nr)
             Assert.True(Id > 100)
+            Dim IdZSelect As Integer
+            Assert.True(sql_Insert_ID_Identity(Con, True, IdZSelect, "dok_Id", "insert into dbo.dok__Dokument (dok_Typ, dok_NrPelny) select 2, 'FS 98/2026'"))
+            Assert.Equal(Id + 1, IdZSelect)
             Assert.Equal(1, tbl_insIdent_max_id(Con, "tw__Towar", 5))
             Assert.Equal(6, tbl_insIdent_max_id(Con, "tw__Towar", 1))
             Assert.Equal(100, tbl_insIdent_max_id(Con, " dok__Dokument ", 2))

@@ -53,11 +53,12 @@ Public Class GT_COM
             ' Doubling the quotes keeps the identifier inside the SQL literal.
             rsw.Open("SELECT uz_id, uz_Nazwisko, uz_Imie, uz_Haslo FROM dbo.pd_Uzytkownik WHERE uz_Identyfikator='" & Replace(pzest.PersonelIdentyfikator, "'", "''") & "'", con)
 
-            If rsw.RecordCount = 0 Then blad("Brak podanego użytkownika w bazie danych", Nothing, Nothing, Nothing) : Return GTStruct
+            If rsw.RecordCount = 0 Then rsw.Close() : blad("Brak podanego użytkownika w bazie danych", Nothing, Nothing, Nothing) : Return GTStruct
             With GTStruct
                 .GTUserHaslo = CStr(rsw.Fields("uz_Haslo").Value)
                 .GTUserId = CInt(rsw.Fields("uz_id").Value)
                 .GTUserNazwiskoImie = rsw.Fields("uz_Nazwisko").Value + " " + rsw.Fields("uz_imie").Value
+                rsw.Close()
                 .SqlBaza = InitStringValue(tempstr, "Initial Catalog=")
                 .SqlSrv = InitStringValue(tempstr, "Source=")
                 .SqlLogin = ""
@@ -92,11 +93,12 @@ Public Class GT_COM
             ' Connection Timeout=0 makes the open wait without a time limit.
             If cnSQL.State <> Data.ConnectionState.Open Then cnSQL.Open()
 
-            If Not sql_Exec(cnSQL, True, sqlSQLarray, "Błąd inicjalizacji połączenia SQL", Nothing, Nothing, 1500) Then Return GTStruct
+            If Not sql_Exec(cnSQL, True, sqlSQLarray, "Błąd inicjalizacji połączenia SQL", Nothing, Nothing, 1500) Then cnSQL.Close() : Return GTStruct
             GTStruct.SqlConn = cnSQL
             GTStruct.InitOK = True
         Catch ex As Exception
             blad("Błąd połączenia z bazą danych", ex, Nothing, Nothing)
+            ZamknijSQL(cnSQL)
             ' On any exception the caller gets a default structure: InitOK False and GTWersja 0,
             ' not -1.
             Exit Function

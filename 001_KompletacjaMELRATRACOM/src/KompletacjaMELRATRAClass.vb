@@ -1,7 +1,7 @@
 Public Class KompletacjaMELRATRAClass
     Implements ZestManLib.IZestawienieWlasne
     ''' <summary>
-    ''' Shared, so all instances see one structure, replaced on every Wykonaj.
+    ''' Shared, so all instances see one structure, replaced on every Wykonaj once its connection is closed.
     ''' </summary>
     Public Shared GTStruct As GT_COM.StructBazaSQL
 
@@ -29,6 +29,7 @@ Public Class KompletacjaMELRATRAClass
         Dim ZestEkePlikEXE As String = "KompletacjaMELRATRA.exe"
 
         Try
+            ZamknijSQL(GTStruct.SqlConn)
             GTStruct = GT_COM.GTConnection(pZestawienieComDane)
             If Not GTStruct.InitOK Then blad("Bład uruchomienia połączenia z bazą Insert GT", Nothing, Nothing, Nothing) : Exit Sub
 

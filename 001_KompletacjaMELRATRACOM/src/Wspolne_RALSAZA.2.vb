@@ -248,8 +248,10 @@ Partial Public Class Wspolne_RALSAZA
 
         If sql_Insert_ID_Identity Then
             Dim sqlWynik As String = "DECLARE @tmp_ralsaza_Inserted_tbl TABLE (ID INT)" & NewLine()
-            If SqlSelect.Contains("VALUES") Then
-                sqlWynik += SqlSelect.Replace("VALUES", " OUTPUT Inserted." & Nazwa_Pola_ID & " INTO @tmp_ralsaza_Inserted_tbl VALUES ") & NewLine()
+            ' OUTPUT trafia tylko przed pierwsze słowo VALUES albo SELECT (bez względu na wielkość liter).
+            Dim Wstaw As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(SqlSelect, "\b(VALUES|SELECT)\b", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+            If Wstaw.Success Then
+                sqlWynik += SqlSelect.Insert(Wstaw.Index, " OUTPUT Inserted." & Nazwa_Pola_ID & " INTO @tmp_ralsaza_Inserted_tbl ") & NewLine()
                 sqlWynik += "SELECT ID FROM @tmp_ralsaza_Inserted_tbl"
 
                 Try
@@ -272,6 +274,8 @@ Partial Public Class Wspolne_RALSAZA
                     blad(BladOpis, ex, Nothing, Nothing)
                     sql_Insert_ID_Identity = False
                 End Try
+            Else
+                blad(BladOpis, Nothing, Nothing, Nothing) : sql_Insert_ID_Identity = False
             End If
         End If
         SqlCmd.Dispose()

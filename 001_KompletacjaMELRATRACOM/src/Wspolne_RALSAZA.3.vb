@@ -693,9 +693,14 @@ Partial Public Class Wspolne_RALSAZA
         WinFormToolTip.Show(txt, obj.TopLevelControl, CInt(Poz.X + obj.Size.Width / 2), wynik, 1)
         WinFormToolTip.Show(txt, obj.TopLevelControl, CInt(Poz.X + obj.Size.Width / 2), wynik, 5000)
     End Sub
+    ''' <summary>
+    ''' Jeden ToolTip na wątek dla TipShowUni bez podanego ToolTipa (tworzony przy pierwszym użyciu).
+    ''' </summary>
+    <ThreadStatic> Private Shared TipUniWspolny As ToolTip
     Public Shared Sub TipShowUni(ByVal obj As Control, ByVal tekst As String, Optional ByVal PodzielSlowa As Boolean = True, Optional ByVal MnoznikWysokosci As Decimal = 1.5)
 
-        Call TipShowUni(obj, New ToolTip, tekst, PodzielSlowa, MnoznikWysokosci)
+        If TipUniWspolny Is Nothing Then TipUniWspolny = New ToolTip
+        Call TipShowUni(obj, TipUniWspolny, tekst, PodzielSlowa, MnoznikWysokosci)
 
 
     End Sub

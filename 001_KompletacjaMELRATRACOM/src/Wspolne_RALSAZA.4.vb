@@ -197,7 +197,7 @@ Partial Public Class Wspolne_RALSAZA
         If EmailAddress.Contains("<") Or EmailAddress.Contains(">") Then
             ZnakAdres1 = EmailAddress.IndexOf("<")
             ZnakAdres2 = EmailAddress.IndexOf(">")
-            If ZnakAdres1 < ZnakAdres2 Then
+            If ZnakAdres1 >= 0 AndAlso ZnakAdres1 < ZnakAdres2 Then
                 Adres2 = EmailAddress.Substring(ZnakAdres1 + 1, ZnakAdres2 - ZnakAdres1 - 1).Replace(" ", "")
                 Adres1 = EmailAddress.Remove(ZnakAdres1, ZnakAdres2 - ZnakAdres1 + 1).Replace(" ", "")
                 If Adres1.Contains("@") AndAlso Not Adres2.Contains("@") Then
@@ -358,8 +358,8 @@ Partial Public Class Wspolne_RALSAZA
 
             MyEmail.IsBodyHtml = HTML
             If HTML And Email_EmbeddedImagesHTML Then
-                ' Group 1 captures the src value together with its quotes, and only double
-                ' quotes are trimmed off below. Each image that yields a resource gets its src
+                ' Group 1 captures the src value together with its quotes, and both double and
+                ' single quotes are trimmed off below. Each image that yields a resource gets its src
                 ' replaced by a quoted cid reference.
                 ImageNKeywordsCode = System.Text.RegularExpressions.Regex.Matches(Email_Body, "<img[^>]*?src\s*=\s*([""']?[^'"">]+?['""])[^>]*?>", System.Text.RegularExpressions.RegexOptions.IgnoreCase Or System.Text.RegularExpressions.RegexOptions.Multiline Or System.Text.RegularExpressions.RegexOptions.IgnorePatternWhitespace)
 
@@ -370,7 +370,7 @@ Partial Public Class Wspolne_RALSAZA
                         Dim res As System.Net.Mail.LinkedResource = Nothing
                         If ImgMatch.Groups.Count > 1 Then
                             AdresTemp = ImgMatch.Groups(1).Value
-                            AdresTemp = AdresTemp.Trim(New Char() {ChrW(34)})
+                            AdresTemp = AdresTemp.Trim(New Char() {ChrW(34), "'"c})
                             ' Addresses starting with http are downloaded now and the MIME
                             ' type is taken from the response. The resource gets no explicit
                             ' ContentId, and the cid written into the body is read from
@@ -611,13 +611,16 @@ Partial Public Class Wspolne_RALSAZA
                 ' steps ends at 9.5. If MaxWidth is too small for any positive size, the Font
                 ' constructor throws, and the method reports the error and returns False.
                 While ev.Graphics.MeasureString(StringToPring, FontUsed).Width > MaxWidth
+                    Dim FontPoprzedni As Font = FontUsed
                     FontUsed = New System.Drawing.Font(FontToPrint.FontFamily, FontUsed.Size - 0.25, FontToPrint.Style, FontToPrint.Unit, FontToPrint.GdiCharSet)
+                    If FontPoprzedni IsNot FontToPrint Then FontPoprzedni.Dispose()
                 End While
             End If
             ' Centering offsets by half the spare width, so MaxWidth 200 and text width 150
             ' start at PosX + 25. Text still wider than MaxWidth gives a negative offset and
             ' starts left of PosX.
-            ev.Graphics.DrawString(StringToPring, FontUsed, PBrush, PosX + If(CenterString, (MaxWidth - ev.Graphics.MeasureString(StringToPring, FontUsed).Width) / 2, 0), PosY, New System.Drawing.StringFormat)
+            ev.Graphics.DrawString(StringToPring, FontUsed, PBrush, PosX + If(CenterString, (MaxWidth - ev.Graphics.MeasureString(StringToPring, FontUsed).Width) / 2, 0), PosY)
+            If FontUsed IsNot FontToPrint Then FontUsed.Dispose()
             PrintStringMaxWidth = True
         Catch ex As Exception
             blad("Błąd drukowania", ex, Nothing, Nothing)

@@ -56,6 +56,10 @@ Namespace ADODB
                 Return New Field With {.Value = Tabela.Rows(0).Item(Nazwa)}
             End Get
         End Property
+
+        Public Sub Close()
+            Tabela = Nothing
+        End Sub
     End Class
 
 End Namespace

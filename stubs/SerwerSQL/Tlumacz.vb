@@ -153,8 +153,8 @@ Public Class Tlumacz
         Dim Sql As String = Wynik.ToString
         Dim Top As Match = Regex.Match(Sql, "^\s*SELECT\s+TOP\s*\(?\s*(\d+)\s*\)?\s", IC)
         If Top.Success Then Sql = "SELECT " & Sql.Substring(Top.Length) & " LIMIT " & Top.Groups(1).Value
-        Return Regex.Replace(Sql, "^(INSERT\s+INTO\s+.+?)\s+OUTPUT\s+Inserted\.(\w+)\s+INTO\s+(\w+)\s+VALUES\s*(.*)$",
-                             "WITH _ins AS ($1 VALUES $4 RETURNING $2) INSERT INTO $3 SELECT $2 FROM _ins", IC Or RegexOptions.Singleline)
+        Return Regex.Replace(Sql, "^(INSERT\s+INTO\s+.+?)\s+OUTPUT\s+Inserted\.(\w+)\s+INTO\s+(\w+)\s+(VALUES|SELECT)\b\s*(.*)$",
+                             "WITH _ins AS ($1 $4 $5 RETURNING $2) INSERT INTO $3 SELECT $2 FROM _ins", IC Or RegexOptions.Singleline)
     End Function
 
     Private Function Zamien(Kod As String, Parametry As List(Of String)) As String
