@@ -674,7 +674,7 @@ Public Class GT_DokList
             If LPoczZK Then
                 ' Status options 5 and 6, filtered in UstawDGV, are offered only when the list
                 ' holds ZK types and no ZD.
-                LwynikInit = cmbM_Status.Dodaj(New String() {"zrealizowane zaliczkową cząstkową", "zrealizowane zaliczkową końcową"}, 5, -2)
+                If LwynikInit Then LwynikInit = cmbM_Status.Dodaj(New String() {"zrealizowane zaliczkową cząstkową", "zrealizowane zaliczkową końcową"}, 5, -2)
             End If
         End If
         If LPoczZD Or LPoczZK Then

@@ -217,9 +217,15 @@ Public Class GT_SferaGT
             End If
         End Try
 
-        ' After any failure every module reference is dropped, so no later call can reach a
-        ' half-started session.
+        ' After any failure a module started here is ended and every module reference is dropped,
+        ' so no later call can reach a half-started session.
         If Not Wynik Then
+            For Each Modul As Object In {_oMELRATRA, _oRGT, _oGGT, _oGeGT, _oNav}
+                Try
+                    If Modul IsNot Nothing Then Modul.Zakoncz()
+                Catch ex As Exception
+                End Try
+            Next
             _oMELRATRA = Nothing
             _oRGT = Nothing
             _oGGT = Nothing
@@ -577,6 +583,8 @@ Public Class GT_SferaGT
         Dim liObj As KontrahenciManager = Nothing
 
         Try
+            ' Cleared first, so a text remains only for an unsupported module or an error.
+            _OstatniKomunikatBledu = ""
             If CzyNavireo Then
                 liObj = oNav.KontrahenciManager
             Else
@@ -591,11 +599,6 @@ Public Class GT_SferaGT
                         _OstatniKomunikatBledu = "Obiekt nie wspierany przez program"
                 End Select
             End If
-
-            ' After this line OstatniKomunikatBledu is empty whenever no exception was thrown,
-            ' including when the module is not supported. Callers must test the result for
-            ' Nothing.
-            _OstatniKomunikatBledu = ""
 
         Catch ex As Exception
             _OstatniKomunikatBledu = blad_opis("Błąd ustawienia managera kontrahentów. ", ex, Nothing, Nothing, True, False)
@@ -617,6 +620,7 @@ Public Class GT_SferaGT
         Dim liObj As TowaryManager = Nothing
 
         Try
+            _OstatniKomunikatBledu = ""
             If CzyNavireo Then
                 liObj = oNav.TowaryManager
             Else
@@ -629,7 +633,6 @@ Public Class GT_SferaGT
                         _OstatniKomunikatBledu = "Obiekt nie wspierany przez program"
                 End Select
             End If
-            _OstatniKomunikatBledu = ""
 
         Catch ex As Exception
             _OstatniKomunikatBledu = blad_opis("Błąd ustawienia managera towarów. ", ex, Nothing, Nothing, True, False)
@@ -651,6 +654,7 @@ Public Class GT_SferaGT
         Dim liObj As SuDokumentyManager = Nothing
 
         Try
+            _OstatniKomunikatBledu = ""
             If CzyNavireo Then
                 liObj = oNav.SuDokumentyManager
             Else
@@ -660,7 +664,6 @@ Public Class GT_SferaGT
                     _OstatniKomunikatBledu = "Obiekt nie wspierany przez program"
                 End If
             End If
-            _OstatniKomunikatBledu = ""
 
         Catch ex As Exception
             _OstatniKomunikatBledu = blad_opis("Błąd ustawienia managera dokumentów. ", ex, Nothing, Nothing, True, False)
@@ -682,6 +685,7 @@ Public Class GT_SferaGT
         Dim liObj As FinManager = Nothing
 
         Try
+            _OstatniKomunikatBledu = ""
             If CzyNavireo Then
                 liObj = oNav.FinManager
             Else
@@ -694,7 +698,6 @@ Public Class GT_SferaGT
                         _OstatniKomunikatBledu = "Obiekt nie wspierany przez program"
                 End Select
             End If
-            _OstatniKomunikatBledu = ""
 
         Catch ex As Exception
             _OstatniKomunikatBledu = blad_opis("Błąd ustawienia managera dokumentów. ", ex, Nothing, Nothing, True, False)
@@ -716,6 +719,7 @@ Public Class GT_SferaGT
         Dim liObj As WyciagiBankoweManager = Nothing
 
         Try
+            _OstatniKomunikatBledu = ""
             If CzyNavireo Then
                 liObj = oNav.WyciagiBankoweManager
             Else
@@ -728,7 +732,6 @@ Public Class GT_SferaGT
                         _OstatniKomunikatBledu = "Obiekt nie wspierany przez program"
                 End Select
             End If
-            _OstatniKomunikatBledu = ""
 
         Catch ex As Exception
             _OstatniKomunikatBledu = blad_opis("Błąd ustawienia managera dokumentów. ", ex, Nothing, Nothing, True, False)
@@ -751,6 +754,7 @@ Public Class GT_SferaGT
         Dim liObj As DkrManager = Nothing
 
         Try
+            _OstatniKomunikatBledu = ""
             If CzyNavireo Then
                 liObj = oNav.DkrManager
             Else
@@ -763,7 +767,6 @@ Public Class GT_SferaGT
                         _OstatniKomunikatBledu = "Obiekt nie wspierany przez program"
                 End Select
             End If
-            _OstatniKomunikatBledu = ""
 
         Catch ex As Exception
             _OstatniKomunikatBledu = blad_opis("Błąd ustawienia managera dokumentów. ", ex, Nothing, Nothing, True, False)

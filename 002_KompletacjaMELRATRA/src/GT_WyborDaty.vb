@@ -482,7 +482,7 @@ Public Class GT_WyborDaty
             If ProcToRunAfterClick Is Nothing = False Then ProcToRunAfterClick(Me, Nothing)
          End If
       Catch ex As Exception
-
+         blad("Błąd wyboru okresu", ex, Nothing, Nothing)
       End Try
    End Sub
    Private Sub MnuNieokreslony_Click(ByVal sender As System.Object, e As EventArgs)

@@ -238,7 +238,7 @@ Public Class GT_WyborMagazynu
         Next
 
         If MagId < 0 Then
-            MnuDowolny_Click(MnuDowolny, Nothing)
+            If LCzyJestOpcjaDowolny Then MnuDowolny_Click(MnuDowolny, Nothing) Else OK = False
         Else
             'jest magazyn wybrany na starcie - sprawdzamy czy zostal wybrany	
             If PozCheck < 0 Then
@@ -308,7 +308,7 @@ Public Class GT_WyborMagazynu
                 End If
             End If
         Catch ex As Exception
-
+            blad("Błąd wyboru magazynu", ex, Nothing, Nothing)
         End Try
     End Sub
 
@@ -316,8 +316,8 @@ Public Class GT_WyborMagazynu
         LMagazynId = -1
         LMagazynNazwa = "(dowolny)"
         LMagazynDowolny = True
-        MenuCheck(MnuDowolny, Nothing)
         LMagazynGlowny = False
+        MenuCheck(MnuDowolny, Nothing)
 
     End Sub
 

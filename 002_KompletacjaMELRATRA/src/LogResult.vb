@@ -122,8 +122,11 @@ Public Class LogResult
     Dim ff As DelegateSetLog = AddressOf SetLog_TS
     If Lffm IsNot Nothing Then
       ' Invoke is synchronous, so the caller waits until the form thread has added the text. When
-      ' no window is open, the message is silently ignored.
-      Lffm.Invoke(ff, New Object() {opis, LToFront})
+      ' no window is open, or it closes meanwhile, the message is silently ignored.
+      Try
+        Lffm.Invoke(ff, New Object() {opis, LToFront})
+      Catch ex As Exception
+      End Try
     End If
   End Sub
 
@@ -133,7 +136,10 @@ Public Class LogResult
   Public Sub LogResultRTF(ByVal Opis As String)
     Dim ffRTF As DelegateSetLogRTF = AddressOf SetLog_TS_RTF
     If Lffm IsNot Nothing Then
-      Lffm.Invoke(ffRTF, New Object() {Opis, LToFront})
+      Try
+        Lffm.Invoke(ffRTF, New Object() {Opis, LToFront})
+      Catch ex As Exception
+      End Try
     End If
   End Sub
 
@@ -144,7 +150,10 @@ Public Class LogResult
   Public Sub LogInfoStatus(ByVal opis As String)
     Dim ff As DelegateSetInfoStatus = AddressOf SetInfoStatus_TS
     If Lffm IsNot Nothing Then
-      Lffm.Invoke(ff, New Object() {opis})
+      Try
+        Lffm.Invoke(ff, New Object() {opis})
+      Catch ex As Exception
+      End Try
     End If
   End Sub
 
@@ -154,7 +163,10 @@ Public Class LogResult
   Public Sub LogPrzyciski()
     Dim ff As DelegateSetPrzyciski = AddressOf SetPrzyciski_TS
     If Lffm IsNot Nothing Then
-      Lffm.Invoke(ff)
+      Try
+        Lffm.Invoke(ff)
+      Catch ex As Exception
+      End Try
     End If
   End Sub
 
@@ -164,14 +176,20 @@ Public Class LogResult
   Public Sub LogToFront()
     Dim ff As DelegateToFront = AddressOf SetLog_ToFront
     If Lffm IsNot Nothing Then
-      Lffm.Invoke(ff)
+      Try
+        Lffm.Invoke(ff)
+      Catch ex As Exception
+      End Try
     End If
   End Sub
 
   Public Sub LogProcent(ByVal prc As Integer)
     Dim ff As DelegateSetProcent = AddressOf SetProcent_TS
     If Lffm IsNot Nothing Then
-      Lffm.Invoke(ff, New Object() {prc})
+      Try
+        Lffm.Invoke(ff, New Object() {prc})
+      Catch ex As Exception
+      End Try
     End If
   End Sub
 
@@ -216,8 +234,12 @@ Public Class LogResult
   Public Sub PgStop()
     If LbgwLogResult_work Then
       Dim ff As DelegateClose = AddressOf SetClose_TS
-      ' Closing the form on its own thread ends ShowDialog in bw_DoWork.
-      Lffm.Invoke(ff)
+      ' Closing the form on its own thread ends ShowDialog in bw_DoWork. A window that the user
+      ' closed meanwhile needs nothing more.
+      Try
+        Lffm.Invoke(ff)
+      Catch ex As Exception
+      End Try
       LForm.BringToFront()
       ' Briefly setting TopMost lifts the caller's form above other windows. The next lines
       ' restore the value saved in PgStart.

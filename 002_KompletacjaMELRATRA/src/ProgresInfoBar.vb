@@ -29,6 +29,7 @@ Public Class ProgresInfoBar
         LTXInfo = TextInfo
         LForm = MeForm
         LFormTopMost = MeForm.TopMost
+        LPrc = 0
         LbgwLogResult = New BackgroundWorker
         LbgwLogResult.WorkerSupportsCancellation = True
         LbgwLogResult_work = True
@@ -49,7 +50,7 @@ Public Class ProgresInfoBar
         ' sized 800x600 with a 400x100 dialog gives (300,300).
         If LForm.Width < Lffm.Width Or LForm.Height < Lffm.Height Then
             Dim Raster As Rectangle = screen.GetWorkingArea(LForm.Location)
-            Lffm.StartPoint = New Point((Raster.Width - Lffm.Width) / 2, (Raster.Height - Lffm.Height) / 2) 'ustawienie na ekranie
+            Lffm.StartPoint = New Point(Raster.X + (Raster.Width - Lffm.Width) / 2, Raster.Y + (Raster.Height - Lffm.Height) / 2) 'ustawienie na ekranie
         Else
             Lffm.StartPoint = New Point(LForm.Location.X + (LForm.Width - Lffm.Width) / 2, LForm.Location.Y + (LForm.Height - Lffm.Height) / 2) 'rodzic_location.x + (rodzic_width - child_width) / 2,
         End If
@@ -101,7 +102,7 @@ Public Class ProgresInfoBar
         End If
     End Sub
     Public Sub ProgressPercent(prc As Integer)
-        ' A value equal to the last one is skipped. LPrc is not reset by PgStart.
+        ' A value equal to the last one is skipped. PgStart resets LPrc to the new bar's 0.
         If LbgwLogResult_work AndAlso prc <> LPrc Then
             Try
                 LPrc = prc
