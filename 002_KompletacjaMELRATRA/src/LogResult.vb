@@ -123,10 +123,7 @@ Public Class LogResult
     If Lffm IsNot Nothing Then
       ' Invoke is synchronous, so the caller waits until the form thread has added the text. When
       ' no window is open, or it closes meanwhile, the message is silently ignored.
-      Try
-        Lffm.Invoke(ff, New Object() {opis, LToFront})
-      Catch ex As Exception
-      End Try
+      WywolajNaOknie(ff, New Object() {opis, LToFront})
     End If
   End Sub
 
@@ -136,10 +133,7 @@ Public Class LogResult
   Public Sub LogResultRTF(ByVal Opis As String)
     Dim ffRTF As DelegateSetLogRTF = AddressOf SetLog_TS_RTF
     If Lffm IsNot Nothing Then
-      Try
-        Lffm.Invoke(ffRTF, New Object() {Opis, LToFront})
-      Catch ex As Exception
-      End Try
+      WywolajNaOknie(ffRTF, New Object() {Opis, LToFront})
     End If
   End Sub
 
@@ -150,10 +144,7 @@ Public Class LogResult
   Public Sub LogInfoStatus(ByVal opis As String)
     Dim ff As DelegateSetInfoStatus = AddressOf SetInfoStatus_TS
     If Lffm IsNot Nothing Then
-      Try
-        Lffm.Invoke(ff, New Object() {opis})
-      Catch ex As Exception
-      End Try
+      WywolajNaOknie(ff, New Object() {opis})
     End If
   End Sub
 
@@ -163,10 +154,7 @@ Public Class LogResult
   Public Sub LogPrzyciski()
     Dim ff As DelegateSetPrzyciski = AddressOf SetPrzyciski_TS
     If Lffm IsNot Nothing Then
-      Try
-        Lffm.Invoke(ff)
-      Catch ex As Exception
-      End Try
+      WywolajNaOknie(ff)
     End If
   End Sub
 
@@ -176,20 +164,14 @@ Public Class LogResult
   Public Sub LogToFront()
     Dim ff As DelegateToFront = AddressOf SetLog_ToFront
     If Lffm IsNot Nothing Then
-      Try
-        Lffm.Invoke(ff)
-      Catch ex As Exception
-      End Try
+      WywolajNaOknie(ff)
     End If
   End Sub
 
   Public Sub LogProcent(ByVal prc As Integer)
     Dim ff As DelegateSetProcent = AddressOf SetProcent_TS
     If Lffm IsNot Nothing Then
-      Try
-        Lffm.Invoke(ff, New Object() {prc})
-      Catch ex As Exception
-      End Try
+      WywolajNaOknie(ff, New Object() {prc})
     End If
   End Sub
 
@@ -229,6 +211,16 @@ Public Class LogResult
   End Sub
 
   ''' <summary>
+  ''' Invoke na oknie logu. Okno zamknięte lub wyczyszczone w międzyczasie niczego nie zmienia.
+  ''' </summary>
+  Private Sub WywolajNaOknie(ByVal Procedura As [Delegate], ByVal ParamArray Argumenty() As Object)
+    Try
+      Lffm.Invoke(Procedura, Argumenty)
+    Catch ex As Exception
+    End Try
+  End Sub
+
+  ''' <summary>
   ''' Zamknięcie okienka View Progress
   ''' </summary>
   Public Sub PgStop()
@@ -236,10 +228,7 @@ Public Class LogResult
       Dim ff As DelegateClose = AddressOf SetClose_TS
       ' Closing the form on its own thread ends ShowDialog in bw_DoWork. A window that the user
       ' closed meanwhile needs nothing more.
-      Try
-        Lffm.Invoke(ff)
-      Catch ex As Exception
-      End Try
+      WywolajNaOknie(ff)
       LForm.BringToFront()
       ' Briefly setting TopMost lifts the caller's form above other windows. The next lines
       ' restore the value saved in PgStart.
