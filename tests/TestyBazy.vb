@@ -1,4 +1,4 @@
-' Zadania bazodanowe części 001 przez zastępstwo SQL Server (stubs/start.sh musi działać).
+' Zadania bazodanowe biblioteki KompletacjaMELRATRACOM przez zastępstwo SQL Server (stubs/start.sh musi działać).
 Imports System.Data.SqlClient
 Imports KompletacjaMELRATRA_COM
 

@@ -1,4 +1,4 @@
-' Zadania części 001 bez bazy danych: komunikaty, licencja, teksty i daty, XML, e-mail, formularze, GT_COM.
+' Zadania biblioteki KompletacjaMELRATRACOM bez bazy danych: komunikaty, licencja, teksty i daty, XML, e-mail, formularze, GT_COM.
 Imports System.Xml
 Imports KompletacjaMELRATRA_COM
 

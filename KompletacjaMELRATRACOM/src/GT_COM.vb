@@ -104,7 +104,6 @@ Public Class GT_COM
             Exit Function
         End Try
         'ustalnie wersji bazy
-        ReDim sqlSQLarray(-1)
         sqlSQLarray = pzest.WersjaBazyDanych.Split("."c)
         GTStruct.GTWersja = -1
         ' The version is the second dot-separated part, and only when there are at least three

@@ -17,7 +17,7 @@ Public Class KompletacjaMELRATRAClass
     End Property
     ReadOnly Property Programy() As Integer Implements ZestManLib.IZestawienieWlasne.Programy
         Get
-            Programy = CInt(ZestManLib.ComProgramINT.gt)
+            Programy = ZestManLib.ComProgramINT.gt
         End Get
     End Property
     Sub Wykonaj(ByVal pZestawienieComDane As ZestManLib.IZestawienieComDane) Implements ZestManLib.IZestawienieWlasne.Wykonaj
@@ -26,7 +26,7 @@ Public Class KompletacjaMELRATRAClass
         Dim ParamString As String
         ' There are ten slots, but only indexes 0 to 8 are sent.
         Dim [ParamArray](9) As String
-        Dim ZestEkePlikEXE As String = "KompletacjaMELRATRA.exe"
+        Dim ProgramPlikEXE As String = "KompletacjaMELRATRA.exe"
 
         Try
             ZamknijSQL(GTStruct.SqlConn)
@@ -51,7 +51,7 @@ Public Class KompletacjaMELRATRAClass
             ParamString = Str2Hex(ParamString)
             ProgramWPath = GT_COM.DllFileName("KompletacjaMELRATRA_COM.KompletacjaMELRATRAClass")
             ' The executable is expected in the same folder as the registered DLL file.
-            ProgramWPath = IO.Path.GetDirectoryName(ProgramWPath) & "\" & ZestEkePlikEXE
+            ProgramWPath = IO.Path.GetDirectoryName(ProgramWPath) & "\" & ProgramPlikEXE
 
             ' Launch is refused while any local process named KompletacjaMELRATRA runs, compared
             ' case-insensitively.

@@ -712,12 +712,12 @@ Partial Public Class Wspolne_RALSAZA
     ''' <remarks></remarks>
     Public Shared Function StrIsLastCharWhite(ByVal strText As String) As Boolean
         Dim tmpChar As Char
-        Dim Kec As Boolean = False
+        Dim Wynik As Boolean = False
         If strText.Length >= 1 Then
             tmpChar = Strings.Right(strText, 1)
-            If tmpChar = "." Or tmpChar = "," Or tmpChar = ";" Or tmpChar = "-" Then Kec = True
+            If tmpChar = "." Or tmpChar = "," Or tmpChar = ";" Or tmpChar = "-" Then Wynik = True
         End If
-        Return Kec
+        Return Wynik
     End Function
     ''' <summary>
     ''' Funkcja z ciągu znaków rozdzielonych przecinkami/kropkami/spacjami itp. wycina poszczególne

@@ -182,7 +182,7 @@ Partial Public Class Wspolne_RALSAZA
                                                Optional ByVal trans As SqlClient.SqlTransaction = Nothing) As List(Of PolaWlasne)
         Dim ListaPlWl As New List(Of PolaWlasne)
         Dim RodzajPolaRozszerzony As String = ""
-        'Название пустого поля, которое должно использоваться как первое в списке
+        'Nazwa pustej pozycji, która ma być pierwsza na liście
         If Not String.IsNullOrEmpty(NazwaBrakObslugi) Then
             ' The placeholder has ID 0 and the literal "''" as its column, so it stays apart from
             ' real fields.

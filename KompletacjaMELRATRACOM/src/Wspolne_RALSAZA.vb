@@ -47,7 +47,7 @@ Partial Public Class Wspolne_RALSAZA
 
             errorMessage = blad_opis(opis_par, ex, mycon, db, show_err_msg)
 
-            MsgBox(errorMessage, MsgBoxStyle.Critical, "Numery Licencji dla GET IT".Replace("_", " ").Trim())
+            MsgBox(errorMessage, MsgBoxStyle.Critical, Form1.reg_proj.Replace("_", " ").Trim())
 
         End If
         Return errorMessage
@@ -55,7 +55,7 @@ Partial Public Class Wspolne_RALSAZA
 
 
     Public Shared Sub info(ByVal opis_par As String)
-        MsgBox(opis_par, MsgBoxStyle.Information, "Numery Licencji dla GET IT".Replace("_", " ").Trim())
+        MsgBox(opis_par, MsgBoxStyle.Information, Form1.reg_proj.Replace("_", " ").Trim())
     End Sub
 
     ''' <summary>
