@@ -1,4 +1,4 @@
-' Klasy programu (część 002): wybór okresu i magazynu, ustawienia, okno logu, pasek postępu, sesja Sfery.
+' Klasy programu (KompletacjaMELRATRA): wybór okresu i magazynu, ustawienia, okno logu, pasek postępu, sesja Sfery.
 Imports KompletacjaMELRATRA
 Imports InsERT
 
@@ -225,7 +225,7 @@ Public Class TestyProgramu
             Assert.True(s.SferaStart(Baza, o.Key, Nothing, False, False))
             Assert.Equal(o.Key, s.RodzajProgramu)
             Assert.Equal(2, s.OperatorId)
-            Assert.Equal(o.Value, String.Concat({s.KhManager(), s.TwManager(), s.DokManager(), s.FinManager(), s.WycBankManager(), s.DrkManager()}.Select(Function(m) If(m Is Nothing, "0", "1"))))
+            Assert.Equal(o.Value, String.Concat({s.KhManager(), s.TwManager(), s.DokManager(), s.FinManager(), s.WycBankManager(), s.DkrManager()}.Select(Function(m) If(m Is Nothing, "0", "1"))))
             Assert.Equal(o.Key = ProduktEnum.gtaProduktSubiekt, s.UstawMagazyn(1))
         Next
         Sfera.ZamknijSfera()
@@ -251,7 +251,7 @@ Public Class TestyProgramu
         Assert.True(Sfera.CzyNavireo)
         Assert.Equal(2, Sfera.OperatorId)
         Assert.True(Sfera.UstawMagazyn(1)) : Assert.Equal(1, Sfera.MagazynId)
-        Assert.NotNull(Sfera.DrkManager()) : Assert.NotNull(Sfera.DokManager())
+        Assert.NotNull(Sfera.DkrManager()) : Assert.NotNull(Sfera.DokManager())
         Sfera.SetActiveWindowsSfera(True) : Assert.True(Sfera.oNav.Okno.Widoczne)
         Sfera.ZamknijSfera(False)
         Assert.False(Sfera.oNav.Okno.Widoczne)

@@ -53,7 +53,7 @@ Public Class TestyStartu
     End Function
 
     Private Shared Sub Klawisz(f As GT_DokList, Klucz As Keys)
-        f.GetType.GetMethod("fm_WyborPozycjiDodanie_KeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {Nothing, New KeyEventArgs(Klucz)})
+        f.GetType.GetMethod("GT_DokList_KeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, {Nothing, New KeyEventArgs(Klucz)})
     End Sub
 
     Private Shared Function Zaznaczone(f As GT_DokList) As String()

@@ -132,7 +132,7 @@ Public Class GT_DokList
         Return ListWynik
     End Function
 
-    Private Sub Form1_Shown(sender As Object, e As EventArgs) Handles Me.Shown
+    Private Sub GT_DokList_Shown(sender As Object, e As EventArgs) Handles Me.Shown
         MeTopMost(Me)
     End Sub
     ' Metody Private
@@ -284,7 +284,7 @@ Public Class GT_DokList
         Close()
     End Sub
 
-    Private Sub fm_WyborPozycjiDodanie_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
+    Private Sub GT_DokList_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         If e.KeyCode = Keys.F8 Then
             If PanelF8.Visible Then
                 bt_F8_Zamknij_Click(Nothing, Nothing)
@@ -301,11 +301,11 @@ Public Class GT_DokList
         If PrgInit Then UstawDGV()
     End Sub
 
-    Private Sub tx_F8_Click(sender As Object, e As EventArgs) Handles bt_F8_Czysc.Click
+    Private Sub bt_F8_Czysc_Click(sender As Object, e As EventArgs) Handles bt_F8_Czysc.Click
         tx_F8.Text = "" : DtDok.DefaultView.RowFilter = ""
     End Sub
 
-    Private Sub tx_F8_TextChanged(sender As Object, e As KeyEventArgs) Handles tx_F8.KeyDown
+    Private Sub tx_F8_KeyDown(sender As Object, e As KeyEventArgs) Handles tx_F8.KeyDown
         ' SuppressKeyPress keeps Enter and Esc from reaching the text box.
         If e.KeyCode = Keys.Enter Then e.SuppressKeyPress = True : bt_F8_OK_Click(Nothing, Nothing)
         If e.KeyCode = Keys.Escape Then e.SuppressKeyPress = True : bt_F8_Zamknij_Click(Nothing, Nothing)
@@ -415,7 +415,7 @@ Public Class GT_DokList
             ' image and with an empty tooltip.
             If Not IsDBNull(LRow.Cells("flg_Numer").Value) AndAlso LRow.Cells("flg_Numer").Value > 0 Then
                 ' Mod 100 keeps the index in 0 to 99. Example: flg_Numer 105 uses FlagaImage(5).
-                e.Value = FlagaImage(dgv_dok.Rows(e.RowIndex).Cells("flg_Numer").Value Mod 100) : Komunikat = CStr(LRow.Cells("flg_Text").Value.ToString.Trim)
+                e.Value = FlagaImage(dgv_dok.Rows(e.RowIndex).Cells("flg_Numer").Value Mod 100) : Komunikat = LRow.Cells("flg_Text").Value.ToString.Trim
                 ' A non-empty flag comment replaces the flag text in the tooltip.
                 If Not IsDBNull(LRow.Cells("flg_Komentarz").Value) AndAlso Not String.IsNullOrEmpty(CStr(LRow.Cells("flg_Komentarz").Value)) Then
                     Komunikat = LRow.Cells("flg_Komentarz").Value.ToString.Trim
@@ -634,7 +634,7 @@ Public Class GT_DokList
         Dim RegIntOkres As Integer = GetRegData(LRegNameOkres)
         ' A missing key returns -1999999999 from GetRegData, which becomes 7 here. A value of -1
         ' passes through and is then replaced at the range check below.
-        If RegIntOkres < -1 Then RegIntOkres = 7
+        If RegIntOkres < -1 Then RegIntOkres = enumWyborDatyOkresy.Ostatnie30Dni
         ' Inicjalizacja wyboru Daty
         If LwynikInit Then LwynikInit = CmbM_Okres.Init(lk_Okres, enumWyborDatyOkresy.Ostatnie30Dni)
         If LwynikInit Then CmbM_Okres.DodajUruchomienieProceduryPoZmianieDaty(AddressOf lk_Odswiez_LinkClicked)
@@ -655,7 +655,7 @@ Public Class GT_DokList
         If LwynikInit Then
             ' AndAlso binds tighter than OrElse, so the accepted values are 0 to 7 and 11.
             ' Anything else, including a stored -1, falls back to Ostatnie30Dni.
-            If RegIntOkres < 0 OrElse RegIntOkres > 7 AndAlso RegIntOkres <> 11 Then
+            If RegIntOkres < 0 OrElse RegIntOkres > enumWyborDatyOkresy.Ostatnie30Dni AndAlso RegIntOkres <> enumWyborDatyOkresy.Ostatnie60Dni Then
                 CmbM_Okres.ZmienOkresWyswietlany(enumWyborDatyOkresy.Ostatnie30Dni, Nothing, Nothing, True)
             Else
                 CmbM_Okres.ZmienOkresWyswietlany(CType(RegIntOkres, enumWyborDatyOkresy), Nothing, Nothing, True)
@@ -721,7 +721,7 @@ Public Class GT_DokList
         ' sqlIdGrupyFlag is baked into sqlDok once, here. Later flag reloads in UstawDGV change
         ' sqlIdGrupyFlag, but sqlDok keeps the group list from init. The list is never empty here,
         ' because init fails when LsDokTypWybr is empty and every type adds its group.
-        sqlDok &= "LEFT JOIN fl_Wartosc FW ON (D.dok_Id=FW.flw_IdObiektu AND FW.flw_IdGrupyFlag IN (" & sqlIdGrupyFlag.ToString & ")) LEFT JOIN fl__Flagi F ON FW.flw_IdFlagi=F.flg_Id " & Environment.NewLine
+        sqlDok &= "LEFT JOIN fl_Wartosc FW ON (D.dok_Id=FW.flw_IdObiektu AND FW.flw_IdGrupyFlag IN (" & sqlIdGrupyFlag & ")) LEFT JOIN fl__Flagi F ON FW.flw_IdFlagi=F.flg_Id " & Environment.NewLine
         sqlDok &= "LEFT JOIN dbo.sl_Magazyn MM ON (MM.mag_Id=D.dok_OdbiorcaId AND D.dok_Typ=9) " & Environment.NewLine
         sqlDok &= "LEFT JOIN dbo.sl_Kategoria K ON K.kat_Id=D.dok_KatId  " & Environment.NewLine
         sqlDok &= "LEFT JOIN dbo.vwDok4ZamGrid GR ON D.dok_Id=GR.dok_Id " & Environment.NewLine
@@ -747,7 +747,7 @@ Public Class GT_DokList
             Next
             ' Koniec Budowania SQL
             If Not String.IsNullOrEmpty(sqlIdGrupyFlag) Then
-                LWynikLoadFlagi = sql_Select(MySqlConn, True, DtFlagi, "SELECT flg_id, flg_IdGrupy, flg_Numer, flg_Text FROM dbo.fl__Flagi WHERE flg_IdGrupy IN (" & sqlIdGrupyFlag.ToString & ") ORDER BY flg_IdGrupy, flg_Text", "Błąd odczytu flag", Nothing, 1500, Nothing)
+                LWynikLoadFlagi = sql_Select(MySqlConn, True, DtFlagi, "SELECT flg_id, flg_IdGrupy, flg_Numer, flg_Text FROM dbo.fl__Flagi WHERE flg_IdGrupy IN (" & sqlIdGrupyFlag & ") ORDER BY flg_IdGrupy, flg_Text", "Błąd odczytu flag", Nothing, 1500, Nothing)
                 If LWynikLoadFlagi AndAlso LsGrupaFlag.Count > 0 Then
                     ' Prefixes each flag with its group mnemonic. Example: group 4 with text
                     ' "Pilne" becomes "(FS) Pilne".
@@ -788,7 +788,7 @@ Public Class GT_DokList
         Location = New Point(CInt(Int((SWS.Width - Size.Width) / 2)), CInt(Int((SWS.Height - Size.Height) / 2)))
     End Sub
 
-    Private Sub OdwróćZaznacznieToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles OdwrocZaznacznieToolStripMenuItem.Click
+    Private Sub OdwrocZaznacznieToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles OdwrocZaznacznieToolStripMenuItem.Click
         dgv_dok_UstawAll(True, True)
     End Sub
 
@@ -831,23 +831,20 @@ Public Class GT_DokList
 
     Friend Shared Function GetRegData(RegName As String) As Integer
         Dim RdR As New RegistryConfiguration("KompletacjaMELRATRA", False)
-        Dim LObjResult As Integer = RdR.ReadRegConfigKey(RegName, -1999999999)
-        Return LObjResult
+        Return RdR.ReadRegConfigKey(RegName, -1999999999)
     End Function
 
     Friend Shared Function SetRegData(RegName As String, Value As Integer) As Boolean
-        Dim LWyn As Boolean = True
         Dim RdR As New RegistryConfiguration("KompletacjaMELRATRA", False)
         RdR.WriteRegConfigKey(RegName, Value)
-        ' Always returns True.
-        Return LWyn
+        Return True
     End Function
 
-    Private Sub fm_WyborPozycjiDodanie_Close(sender As Object, e As EventArgs) Handles Me.Closed
+    Private Sub GT_DokList_Closed(sender As Object, e As EventArgs) Handles Me.Closed
         Dim LOkres As Integer = If(CmbM_Okres.WybranyRodzajOkresu = enumWyborDatyOkresy.BrakWyboru, -1, CInt(CmbM_Okres.WybranyRodzajOkresu))
         ' Periods 8, 9 and 10 are stored as 7. BrakWyboru is stored as -1, which the next run
         ' turns into Ostatnie30Dni.
-        If LOkres = 10 Or LOkres = 9 Or LOkres = 8 Then LOkres = 7
+        If LOkres = enumWyborDatyOkresy.DowolnyOkres Or LOkres = enumWyborDatyOkresy.DowolnyRok Or LOkres = enumWyborDatyOkresy.DowolnyMiesiac Then LOkres = enumWyborDatyOkresy.Ostatnie30Dni
         SetRegData(LRegNameOkres, LOkres)
     End Sub
 

@@ -88,7 +88,7 @@ Public Class GT_SferaGT
                         ' The SQL authentication mode follows WinAuth. The operator is always
                         ' logged in with mixed authentication, using GTUserId and the decoded
                         ' password.
-                        _oNav.Zaloguj(myConnObj.SqlSrv, CType(If(myConnObj.WinAuth, AutentykacjaEnum.gtaAutentykacjaWindows, AutentykacjaEnum.gtaAutentykacjaMieszana), AutentykacjaEnum), myConnObj.SqlLogin, myConnObj.SqlHaslo, myConnObj.SqlBaza, "", "", AutentykacjaEnum.gtaAutentykacjaMieszana, myConnObj.GTUserId, myConnObj.GTUserHasloOdkodowane)
+                        _oNav.Zaloguj(myConnObj.SqlSrv, If(myConnObj.WinAuth, AutentykacjaEnum.gtaAutentykacjaWindows, AutentykacjaEnum.gtaAutentykacjaMieszana), myConnObj.SqlLogin, myConnObj.SqlHaslo, myConnObj.SqlBaza, "", "", AutentykacjaEnum.gtaAutentykacjaMieszana, myConnObj.GTUserId, myConnObj.GTUserHasloOdkodowane)
                         ' The window starts hidden. It appears only through
                         ' SetActiveWindowsSfera(True).
                         _oNav.Okno.Widoczne = False
@@ -750,7 +750,7 @@ Public Class GT_SferaGT
     ''' <summary>
     ''' Supported for Navireo and Rewizor only.
     ''' </summary>
-    Public Function DrkManager() As DkrManager
+    Public Function DkrManager() As DkrManager
         Dim liObj As DkrManager = Nothing
 
         Try

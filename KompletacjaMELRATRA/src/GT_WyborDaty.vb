@@ -349,7 +349,7 @@ Public Class GT_WyborDaty
          Case Is = enumWyborDatyOkresy.DowolnyDzien
             ' A day before 1900 falls back to today instead of failing. This also covers an
             ' omitted DataOd, which defaults to DateTime.MinValue.
-            If DataOd < #1/1/1900# Then DataOd = CDate(Today)
+            If DataOd < #1/1/1900# Then DataOd = Today
             Me.LDataOd = New DateTime(DataOd.Year, DataOd.Month, DataOd.Day, 0, 0, 0)
             Me.LDataDo = Me.LDataOd
             Me.LDataNieokreslona = False
@@ -529,8 +529,7 @@ Public Class GT_WyborDaty
       Frm.ShowDialog()
       If Frm.CzyOK = True Then
          LDataOd = New DateTime(Frm.WybranyMiesiac.Year, Frm.WybranyMiesiac.Month, 1)
-         ' Example: choosing April gives 1 April to 31 March + 1 month... that is, 1 May minus one
-         ' day = 30 April.
+         ' Example: choosing April gives 1 April to 1 May minus one day = 30 April.
          LDataDo = LDataOd.AddMonths(1).AddDays(-1)
          LDataNieokreslona = False
          MenuCheck(MnuDownMc, Frm.NazwaLink)
@@ -596,8 +595,8 @@ Public Class GT_WyborDaty
    End Sub
 
    Private Sub MnuBiezDzien_Click(ByVal sender As System.Object, e As EventArgs)
-      LDataOd = CDate(Today)
-      LDataDo = CDate(Today)
+      LDataOd = Today
+      LDataDo = Today
       LDataNieokreslona = False
       MenuCheck(MnuBiezDzien, Nothing)
    End Sub

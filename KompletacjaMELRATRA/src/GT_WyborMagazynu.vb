@@ -140,7 +140,6 @@ Public Class GT_WyborMagazynu
                 AddHandler MnuDowolny.Click, AddressOf MnuDowolny_Click
             End If
 
-            Dim MagazynIkonaZ As Integer = -1, PozIkonaZ As Integer = -1
             For poz As Integer = 0 To LDTMagazyn.Rows.Count - 1
                 Dim dr As DataRow = LDTMagazyn.Rows(poz)
 
@@ -333,6 +332,6 @@ Public Class GT_WyborMagazynu
         LMagazynGlowny = CBool(LDTMagazyn.Rows(poz).Item("mag_Glowny"))
         LMagazynNazwa = CStr(LDTMagazyn.Rows(poz).Item("mag_Nazwa"))
 
-        MenuCheck(CType(sender, ToolStripMenuItem), Nothing)
+        MenuCheck(mnu, Nothing)
     End Sub
 End Class

@@ -49,7 +49,7 @@ Public Class ProgresInfoBar
         ' the screen's working area. Otherwise it is centred over the parent: a parent at (100,50)
         ' sized 800x600 with a 400x100 dialog gives (300,300).
         If LForm.Width < Lffm.Width Or LForm.Height < Lffm.Height Then
-            Dim Raster As Rectangle = screen.GetWorkingArea(LForm.Location)
+            Dim Raster As Rectangle = Screen.GetWorkingArea(LForm.Location)
             Lffm.StartPoint = New Point(Raster.X + (Raster.Width - Lffm.Width) / 2, Raster.Y + (Raster.Height - Lffm.Height) / 2) 'ustawienie na ekranie
         Else
             Lffm.StartPoint = New Point(LForm.Location.X + (LForm.Width - Lffm.Width) / 2, LForm.Location.Y + (LForm.Height - Lffm.Height) / 2) 'rodzic_location.x + (rodzic_width - child_width) / 2,
